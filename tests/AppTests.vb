@@ -90,7 +90,7 @@ Public Class AppTests
         Spiele(10, Sub(Nr)
                       If Nr = 0 Then Taste(Keys.Left, True) Else Wand = Position()
                   End Sub)
-        Assert.Equal(New Point(16, 32), Wand) 'centre (32, 48): the last floor pixel
+        Assert.Equal(New Point(16, 32), Wand) 'centre x 32: the first floor pixel beside the wall
     End Sub
 
     <Fact>
