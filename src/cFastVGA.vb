@@ -12,6 +12,7 @@ Namespace CompilerBasic
         Private SPRITEBILD, SCHATTENBILD, ICONBILD, MAPBILD, ZBUFFER, PLAYFIELD2 As Bitmap
         Private MAPCODES(), AMALCODES() As Integer
         Private SYNCHRONISATION As Stopwatch
+        Private ReadOnly SCHRIFT As New Font(FontFamily.GenericMonospace, 8)
 #End Region 'VARS
 
 #Region "LADEN / FREIGEBEN"
@@ -111,10 +112,10 @@ Namespace CompilerBasic
         End Sub
 
         Public Sub TextAusgabe(X As Integer, Y As Integer, Text As String, Transparent As Boolean, Schatten As Boolean)
-            Using g = Graphics.FromImage(ScreenBuffer), Schrift As New Font(FontFamily.GenericMonospace, 8)
-                If Not Transparent Then g.FillRectangle(Brushes.Black, New RectangleF(New PointF(X, Y), g.MeasureString(Text, Schrift)))
-                If Schatten Then g.DrawString(Text, Schrift, Brushes.Black, X + 1, Y + 1)
-                g.DrawString(Text, Schrift, Brushes.White, X, Y)
+            Using g = Graphics.FromImage(ScreenBuffer)
+                If Not Transparent Then g.FillRectangle(Brushes.Black, New RectangleF(New PointF(X, Y), g.MeasureString(Text, SCHRIFT)))
+                If Schatten Then g.DrawString(Text, SCHRIFT, Brushes.Black, X + 1, Y + 1)
+                g.DrawString(Text, SCHRIFT, Brushes.White, X, Y)
             End Using
         End Sub
 #End Region 'ZEICHNEN
