@@ -130,19 +130,19 @@ Module MyMain
         If (MYUSER.MYFASTVGAANIMATION.LeseSteuerrung(CByte(Self))) Then
 
             'Sprite Test    
-            If (MYUSER.GetKeyScann(37) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektX(CByte(Self)) > 2) Then
+            If (MYUSER.GetKeyScann(Keys.Left) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektX(CByte(Self)) > 2) Then
                 MYUSER.MYFASTVGAANIMATION.SetzeRichtung(4, CByte(Self))
             End If
 
-            If (MYUSER.GetKeyScann(39) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektX(CByte(Self)) < 606) Then
+            If (MYUSER.GetKeyScann(Keys.Right) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektX(CByte(Self)) < 606) Then
                 MYUSER.MYFASTVGAANIMATION.SetzeRichtung(6, CByte(Self))
             End If
 
-            If (MYUSER.GetKeyScann(38) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektY(CByte(Self)) > 1) Then
+            If (MYUSER.GetKeyScann(Keys.Up) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektY(CByte(Self)) > 1) Then
                 MYUSER.MYFASTVGAANIMATION.SetzeRichtung(8, CByte(Self))
             End If
 
-            If (MYUSER.GetKeyScann(40) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektY(CByte(Self)) < 351) Then
+            If (MYUSER.GetKeyScann(Keys.Down) AndAlso MYUSER.MYFASTVGAANIMATION.LeseObjektY(CByte(Self)) < 351) Then
                 MYUSER.MYFASTVGAANIMATION.SetzeRichtung(2, CByte(Self))
             End If
 

@@ -32,7 +32,7 @@ Namespace UserDefault
             Return MYPICTUREG
         End Function
 
-        'True while the key with that code is held: 37 left, 38 up, 39 right, 40 down
+        'True while the key with that code is held
         Public Function GetKeyScann(Code As Integer) As Boolean
             Return MYKEYS.Contains(Code)
         End Function
