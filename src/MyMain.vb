@@ -62,9 +62,7 @@ Module MyMain
 
                 If (MYUSER.MYFASTVGAANIMATION.LeseEnabled(CByte(i))) Then
 
-                    Dim ptzidee As String = MYUSER.MYFASTVGAANIMATION.LeseIdee(CByte(i))
-
-                    Select Case (ptzidee) 'CogMoveAll
+                    Select Case (MYUSER.MYFASTVGAANIMATION.LeseIdee(CByte(i))) 'CogMoveAll
 
                         Case "TestSprite" : COGTestSpritePlay(i, DualPlayField)
                         Case "" :
