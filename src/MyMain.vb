@@ -151,10 +151,10 @@ Module MyMain
             ' point (116, 66).
             Dim ptx As Integer = MYUSER.MYFASTVGAANIMATION.LeseObjektX(CByte(Self)) + 16
             Dim pty As Integer = MYUSER.MYFASTVGAANIMATION.LeseObjektY(CByte(Self)) + 16
-            Dim pte As Integer = MYUSER.MYFASTVGAANIMATION.MYFASTVGA.GetMap(MYUSER.MYFASTVGAANIMATION.MYFASTVGA.GetMapOffset(ptx, pty))
+            Dim ptmap As Integer = MYUSER.MYFASTVGAANIMATION.MYFASTVGA.GetMap(MYUSER.MYFASTVGAANIMATION.MYFASTVGA.GetMapOffset(ptx, pty))
 
             ' Tile 2 blocks the sprite: the move is undone for this frame.
-            If (pte = 2) Then
+            If (ptmap = 2) Then
                 'BEEP
                 MYUSER.MYFASTVGAANIMATION.RestorePosition(CByte(Self))
                 Beep()
@@ -208,7 +208,7 @@ Module MyMain
 
             MYUSER.MYFASTVGAANIMATION.MYFASTVGA.SchaueZBuffer(XP, YP)
             'SCHREIBE DIE TEXTE
-            MYUSER.MYFASTVGAANIMATION.MYFASTVGA.TextAusgabe(0, 05, "Objeckt Test", True, True)
+            MYUSER.MYFASTVGAANIMATION.MYFASTVGA.TextAusgabe(0, 5, "Objeckt Test", True, True)
 
             MYUSER.MYFASTVGAANIMATION.MYFASTVGA.EndeSynchronisation(MYUSER.GETPictureG, 40)
 
