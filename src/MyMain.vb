@@ -168,7 +168,7 @@ Module MyMain
         MYUSER.MYFASTVGAANIMATION.Animation(CByte(Self), PlayField, True)
     End Sub 'COG TestSprite
 
-#End Region 'COG > Cog Move Functions
+#End Region 'COG > Cog Functions
 
 #End Region 'COG
 
