@@ -19,7 +19,7 @@ Namespace CompilerBasic
 
 #Region "SYSTEM"
         Public Sub New()
-            For i = 0 To ObjekteMaximal : ObjektFreigabe(CByte(i)) : Next i
+            For i = 0 To ObjekteMaximal : ObjektFreigabe(i) : Next i
         End Sub
 
         'Makes MYFASTVGA's screen buffer of the window's size
