@@ -1,5 +1,5 @@
 ''' <summary>
-''' One test a job, through MyMain's own subs as Main joins them
+''' What the program does, run through MyMain's own subs as Main joins them
 ''' </summary>
 Public Class AppTests
 
